@@ -136,7 +136,7 @@ static int load_frame(struct capwindow *cw, const char *path)
     bits = (int)read_le(data + 28, 2);
     stride = ((width * bits / 8) + 3) & ~3;
     if (data[0] != 'B' || data[1] != 'M' || (bits != 24 && bits != 32) || read_le(data + 30, 4) != 0
-        || width <= 0 || height == 0 || offset + (long)stride * abs(height) > (unsigned long)size) {
+        || width <= 0 || height == 0 || (long)offset + (long)stride * abs(height) > size) {
         free(data);
         return 0;
     }
