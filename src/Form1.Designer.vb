@@ -35,7 +35,7 @@ Partial Class Form1
         Me.ExitToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.ConfigureToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.VideoFormatToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.VideoSettingsToolStripMenuItemz = New System.Windows.Forms.ToolStripMenuItem()
+        Me.VideoSettingsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.btnCopytoclipboard = New System.Windows.Forms.Button()
         CType(Me.picCapture, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.MenuStrip1.SuspendLayout()
@@ -116,7 +116,7 @@ Partial Class Form1
         '
         'ConfigureToolStripMenuItem
         '
-        Me.ConfigureToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.VideoFormatToolStripMenuItem, Me.VideoSettingsToolStripMenuItemz})
+        Me.ConfigureToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.VideoFormatToolStripMenuItem, Me.VideoSettingsToolStripMenuItem})
         Me.ConfigureToolStripMenuItem.Name = "ConfigureToolStripMenuItem"
         Me.ConfigureToolStripMenuItem.Size = New System.Drawing.Size(66, 20)
         Me.ConfigureToolStripMenuItem.Text = "Configure"
@@ -127,11 +127,11 @@ Partial Class Form1
         Me.VideoFormatToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
         Me.VideoFormatToolStripMenuItem.Text = "Video format"
         '
-        'VideoSettingsToolStripMenuItemz
+        'VideoSettingsToolStripMenuItem
         '
-        Me.VideoSettingsToolStripMenuItemz.Name = "VideoSettingsToolStripMenuItemz"
-        Me.VideoSettingsToolStripMenuItemz.Size = New System.Drawing.Size(152, 22)
-        Me.VideoSettingsToolStripMenuItemz.Text = "Video settings"
+        Me.VideoSettingsToolStripMenuItem.Name = "VideoSettingsToolStripMenuItem"
+        Me.VideoSettingsToolStripMenuItem.Size = New System.Drawing.Size(152, 22)
+        Me.VideoSettingsToolStripMenuItem.Text = "Video settings"
         '
         'btnCopytoclipboard
         '
@@ -179,6 +179,6 @@ Partial Class Form1
     Friend WithEvents btnCopytoclipboard As System.Windows.Forms.Button
     Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SaveImageAsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents VideoSettingsToolStripMenuItemz As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VideoSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
 
 End Class

@@ -318,7 +318,7 @@ Public Class Form1
         SendMessage(hHwnd, WM_CAP_DLG_VIDEOFORMAT, 0, 0)
     End Sub
 
-    Private Sub VideoSettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VideoSettingsToolStripMenuItemz.Click
+    Private Sub VideoSettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VideoSettingsToolStripMenuItem.Click
         'video source dialog
         SendMessage(hHwnd, WM_CAP_DLG_VIDEOSOURCE, 0, 0)
     End Sub
