@@ -157,14 +157,7 @@ Public Class Form1
     Private Sub OpenPreviewWindow()
         '
         ' Opens a preview window for the selected device
-        ' Resolution size
         '
-        Dim iHeight As Integer
-        Dim iWidth As Integer
-
-        ' Open Preview window in picturebox
-        iHeight = picCapture.Height
-        iWidth = picCapture.Width
         ' Open preview window inside picturebox
         ' capCreateCaptureWindowA( sName, iStyle, x, y, width, height, ParentWindow, index);
 
