@@ -201,7 +201,6 @@ Public Class Form1
         ' Status-Aware
         ' http://support.microsoft.com/kb/311649
         '
-        Dim bReturn As Boolean
         Dim CapStatusStruct As CAPSTATUS
 
         ' DeviceID is the list position, which matches the driver index only because
@@ -215,8 +214,8 @@ Public Class Form1
             MessageBox.Show("Problems with capture device." & vbNewLine & "Cannot open preview window.", "Video CAP", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
-        ' Check to see if the capture driver is valid
-        bReturn = SendMessage(hHwnd, WM_CAP_GET_STATUS, Runtime.InteropServices.Marshal.SizeOf(CapStatusStruct), CapStatusStruct)
+        ' Ask the capture driver for its status
+        SendMessage(hHwnd, WM_CAP_GET_STATUS, Runtime.InteropServices.Marshal.SizeOf(CapStatusStruct), CapStatusStruct)
         ' The status query runs even after OpenPreviewWindow threw or failed to connect. wParam
         ' carries the structure size the driver may fill.
         Debug.WriteLine(String.Format("Video Size {0} x {1}", CapStatusStruct.uiImageWidth, CapStatusStruct.uiImageHeight))
