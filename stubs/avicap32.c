@@ -36,7 +36,7 @@ struct capwindow {
     long filesize;
     unsigned int *pixels;  /* the frame as 0x00RRGGBB, top row first */
     int frameWidth, frameHeight, bitCount;
-    int scale, rate, preview;
+    int scale, preview;
 };
 
 static Display *display;
@@ -260,8 +260,7 @@ int SendMessageA(int hwnd, int msg, int wParam, void *lParam)
     case WM_CAP_SET_SCALE:
         cw->scale = wParam != 0;
         return 1;
-    case WM_CAP_SET_PREVIEWRATE:
-        cw->rate = wParam;
+    case WM_CAP_SET_PREVIEWRATE: /* a still frame has no rate */
         return 1;
     case WM_CAP_SET_PREVIEW:
         cw->preview = wParam != 0;
